@@ -84,7 +84,7 @@ Public Class wsDorvoTor
     <WebMethod()> Public Function UpdatedOrderItems(ByVal iOrderID As Integer, ByVal bUsePOData As Boolean) As String
         Dim objOrder As New dorvoTor.Order
         If bUsePOData Then
-            objOrder.Item(iOrderID).UpdatePurchaseOrders()
+            objOrder.PurchaseOrders(iOrderID).UpdatePurchaseOrders()
         End If
         objOrder.UpdateOrderDetails(iOrderID, bUsePOData)
         objOrder.OrderID = iOrderID

@@ -1,0 +1,7 @@
+#!/bin/sh
+# Builds every part and runs the tests under Mono.
+set -e
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+dotnet build Backend.sln
+dotnet test Backend.sln --no-build
