@@ -3,5 +3,5 @@
 set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-dotnet build Backend.sln
-dotnet test Backend.sln --no-build
+dotnet build Backend.slnx
+dotnet test Backend.slnx --no-build
