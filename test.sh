@@ -1,8 +1,11 @@
 #!/bin/sh
-# Builds every part, starts the database side (database/start.sh) and runs the tests under Mono.
+# Builds every part, starts the web host with the database side (web/start.sh) and runs the tests
+# under Mono.
 set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Backend.slnx
-database/start.sh
+if [ -f /tmp/fab-web.pid ]; then kill "$(cat /tmp/fab-web.pid)" 2>/dev/null || true; fi
+web/start.sh --no-build >/tmp/fab-web.log 2>&1 &
+until curl -sf -o /dev/null "http://127.0.0.1:8080/fabSupplier/ProcessMaterialOrder.asmx?wsdl"; do sleep 1; done
 dotnet test Backend.slnx --no-build
