@@ -30,7 +30,7 @@ Public Class dsOrders
             .Add("StockAmount", GetType(Decimal))
             .Add("NextDeliveryDate", GetType(Date))
         End With
-        Me.Relations.Add("MaterialOrdersMaterialOrderItems", tblOrders.Columns("OrderID"), tblItems.Columns("OrderID"))
+        Me.Relations.Add(New DataRelation("MaterialOrdersMaterialOrderItems", tblOrders.Columns("OrderID"), tblItems.Columns("OrderID"), False))
     End Sub
 
 End Class
