@@ -36,3 +36,37 @@ Public Module Db
     End Function
 
 End Module
+
+''' <summary>
+''' Rows of FabOperations that the tests build on.
+''' </summary>
+Public Module Fixtures
+
+    Public Function NewUser(ByVal conn As SqlClient.SqlConnection, Optional ByVal isSales As Boolean = False) As String
+        Dim user As String = Db.NewKey("U")
+        Db.Query(conn, "INSERT INTO Users (UserID, FirstName, LastName, Email, IsSales) VALUES (@p0, 'Ada', @p1, 'ada@fab.example', @p2)", user, "Lovelace" & user, isSales)
+        Return user
+    End Function
+
+    Public Function NewCustomer(ByVal conn As SqlClient.SqlConnection) As Integer
+        Dim id As Integer = CInt(Db.Query(conn, "INSERT INTO Customer (CustomerName) VALUES (@p0) RETURNING CustomerID", Db.NewKey("Cust")))
+        Db.Query(conn, "INSERT INTO Addresses (CustomerID, AddressLine1, City, IsPrimary) VALUES (@p0, '9 Quay St', 'Bristol', @p1)", id, True)
+        Db.Query(conn, "INSERT INTO Contacts (CustomerID, FirstName, LastName) VALUES (@p0, 'Cy', 'Buyer')", id)
+        Return id
+    End Function
+
+    Public Function NewOrder(ByVal conn As SqlClient.SqlConnection, ByVal customer As Integer, ByVal user As String, Optional ByVal modState As Object = 9, Optional ByVal created As Object = Nothing) As Integer
+        Return CInt(Db.Query(conn, "INSERT INTO Orders (CustomerID, AddressID, TypeID, Description, DateCreated, modStateID, UserID, CostCalculator) " &
+            "SELECT @p0, AddressID, 'P', 'Test order', @p1, @p2, @p3, 'W' FROM Addresses WHERE CustomerID = @p0 RETURNING OrderID",
+            customer, If(created, Now), If(modState, DBNull.Value), user))
+    End Function
+
+    Public Function NewJob(ByVal conn As SqlClient.SqlConnection, Optional ByVal orderId As Object = Nothing) As Integer
+        Return CInt(Db.Query(conn, "INSERT INTO Jobs (OrderID, Name) VALUES (@p0, @p1) RETURNING JobID", If(orderId, DBNull.Value), Db.NewKey("Job")))
+    End Function
+
+    Public Function NewTask(ByVal conn As SqlClient.SqlConnection, ByVal jobId As Integer) As Integer
+        Return CInt(Db.Query(conn, "INSERT INTO Tasks (TypeID, Name, Hours, JobID) VALUES (1, @p0, 2, @p1) RETURNING TaskID", Db.NewKey("Task"), jobId))
+    End Function
+
+End Module
