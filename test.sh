@@ -12,4 +12,4 @@ dotnet build Backend.slnx
 if [ -f /tmp/fab-web.pid ]; then kill "$(cat /tmp/fab-web.pid)" 2>/dev/null || true; fi
 web/start.sh --no-build >/tmp/fab-web.log 2>&1 &
 until curl -sf -o /dev/null "http://127.0.0.1:8080/fabSupplier/ProcessMaterialOrder.asmx?wsdl"; do sleep 1; done
-dotnet test Backend.slnx --no-build
+dotnet test Backend.slnx --no-build -m:1

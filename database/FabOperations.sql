@@ -252,3 +252,64 @@ BEGIN
     FROM Orders o JOIN CostCalculatorType t ON t.Type = o.CostCalculator WHERE o.OrderID = $1;
     IF NOT FOUND THEN RAISE EXCEPTION 'Order % has no pricing type', $1; END IF;
 END $$;
+
+-- Products and order items (prices of an item are for its whole quantity)
+CREATE TABLE Products (
+    ProductID serial PRIMARY KEY,
+    Name varchar(100) NOT NULL,
+    Description varchar(255),
+    CostPrice numeric(19,4),
+    WholesalePrice numeric(19,4),
+    RetailPrice numeric(19,4),
+    LabourHours float8,
+    WholesaleProfitPercentage float8,
+    RetailProfitPercentage float8
+);
+
+CREATE TABLE OrderItems (
+    OrderItemID serial PRIMARY KEY,
+    OrderID int NOT NULL REFERENCES Orders,
+    ProductID int NOT NULL REFERENCES Products,
+    Quantity int NOT NULL,
+    DateRequired timestamp,
+    modStateID int REFERENCES ModStates,
+    CostPrice numeric(19,4),
+    WholesalePrice numeric(19,4),
+    RetailPrice numeric(19,4)
+);
+
+-- Customer and user details
+CREATE VIEW vw_customeraddresses AS
+    SELECT c.CustomerID, c.CustomerName, a.AddressID, a.AddressLine1, a.AddressLine2, a.City, a.State, a.Zip, a.Country, a.IsPrimary
+    FROM Customer c JOIN Addresses a ON a.CustomerID = c.CustomerID;
+
+CREATE VIEW vw_reporting_users AS
+    SELECT UserID, FirstName, LastName, FirstName + ' ' + LastName AS FullName, Email, IsSales, Active FROM Users;
+
+CREATE VIEW vwUserLookup AS
+    SELECT UserID, FirstName, LastName, FullName, Email FROM vw_reporting_users WHERE Active;
+
+CREATE VIEW vw_SalesUsers AS
+    SELECT UserID, FirstName, LastName, FullName, Email FROM vw_reporting_users WHERE Active AND IsSales;
+
+CREATE VIEW vw_Orders_OrderLookup AS
+    SELECT o.OrderID, o.Description, o.CustomerID, c.CustomerName, o.DateCreated, o.UserID
+    FROM Orders o JOIN Customer c ON c.CustomerID = o.CustomerID;
+
+-- Statistics
+CREATE VIEW vw_Stats_CustomerOrderHistory AS
+    SELECT c.CustomerID, c.CustomerName, o.OrderID, o.Description, o.DateCreated, s.Description AS Status
+    FROM Orders o JOIN Customer c ON c.CustomerID = o.CustomerID LEFT JOIN ModStates s ON s.modStateID = o.modStateID;
+
+CREATE VIEW vw_reporting_OrderDetails AS
+    SELECT o.OrderID, o.Description, o.CustomerID, c.CustomerName, u.FirstName, u.LastName, u.FirstName + ' ' + u.LastName AS FullName,
+        u.Email, o.CostCalculator, isnull(SUM(i.CostPrice), 0) AS TotalCostPrice, isnull(SUM(i.WholesalePrice), 0) AS TotalWholeSalePrice,
+        isnull(SUM(i.RetailPrice), 0) AS TotalRetailPrice, o.DateCreated
+    FROM Orders o JOIN Customer c ON c.CustomerID = o.CustomerID LEFT JOIN Users u ON u.UserID = o.UserID
+        LEFT JOIN OrderItems i ON i.OrderID = o.OrderID
+    GROUP BY o.OrderID, c.CustomerName, u.FirstName, u.LastName, u.Email;
+
+CREATE VIEW vw_reporting_customerdetails AS
+    SELECT c.CustomerID, c.CustomerName, a.AddressLine1, a.AddressLine2, a.City, a.State, a.Zip, a.Country,
+        (SELECT COUNT(*) FROM Orders o WHERE o.CustomerID = c.CustomerID) AS OrderCount
+    FROM Customer c LEFT JOIN Addresses a ON a.CustomerID = c.CustomerID AND a.IsPrimary;
