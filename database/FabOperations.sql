@@ -313,3 +313,126 @@ CREATE VIEW vw_reporting_customerdetails AS
     SELECT c.CustomerID, c.CustomerName, a.AddressLine1, a.AddressLine2, a.City, a.State, a.Zip, a.Country,
         (SELECT COUNT(*) FROM Orders o WHERE o.CustomerID = c.CustomerID) AS OrderCount
     FROM Customer c LEFT JOIN Addresses a ON a.CustomerID = c.CustomerID AND a.IsPrimary;
+
+-- Furniture orders (dorvoTor): the materials each product takes, jobs and tasks, purchase orders.
+CREATE TABLE ProductMaterials (
+    ProductID int NOT NULL REFERENCES Products,
+    MaterialID int NOT NULL REFERENCES Materials,
+    Quantity int NOT NULL,
+    PRIMARY KEY (ProductID, MaterialID)
+);
+
+CREATE VIEW vw_ProductCatalogItems AS
+    SELECT ProductID, Name, Description, CostPrice, WholesalePrice, RetailPrice, LabourHours FROM Products;
+
+CREATE VIEW vw_Orders_OrderItems AS
+    SELECT i.OrderID, i.OrderItemID, i.ProductID, p.Name AS ProductName, i.Quantity, i.DateRequired, i.modStateID,
+        i.CostPrice, i.WholesalePrice, i.RetailPrice
+    FROM OrderItems i JOIN Products p ON p.ProductID = i.ProductID;
+
+CREATE VIEW vw_orders_OrderCustomerAddress AS
+    SELECT o.OrderID, c.CustomerID, c.CustomerName, a.AddressID, a.AddressLine1, a.AddressLine2, a.City, a.State, a.Zip, a.Country
+    FROM Orders o JOIN Customer c ON c.CustomerID = o.CustomerID LEFT JOIN Addresses a ON a.AddressID = o.AddressID;
+
+CREATE VIEW vw_Orders_POSupplierByOrder AS
+    SELECT j.OrderID, po.PurchaseOrderID, po.Type, s.SubmissionType, s.SupplierCustomerID
+    FROM PurchaseOrder po JOIN Jobs j ON j.JobID = po.JobID JOIN Suppliers s ON s.SupplierID = po.SupplierID;
+
+CREATE VIEW vw_Orders_ItemsByPurchaseOrder AS
+    SELECT pi.PurchaseOrderID, m.sku AS SKU, pi.Qty AS QTY FROM POItems pi JOIN Materials m ON m.MaterialID = pi.MaterialID;
+
+CREATE VIEW vw_mailmerge_SupplierAddressByPurchaseOrder AS
+    SELECT po.JobID, po.PurchaseOrderID, po.Type, po.DateCreated, po.DeliveryDate, s.SupplierID, s.Name AS SupplierName,
+        s.AddressLine1, s.AddressLine2, s.City, s.State, s.Zip, s.Country
+    FROM PurchaseOrder po JOIN Suppliers s ON s.SupplierID = po.SupplierID;
+
+CREATE VIEW vw_mailmerge_PurchaseOrderItems AS
+    SELECT po.JobID, pi.PurchaseOrderID, m.sku AS SKU, m.Name AS MaterialName, pi.Qty, pi.RegularPrice, pi.DateRequired, pi.DateAvailable
+    FROM POItems pi JOIN PurchaseOrder po ON po.PurchaseOrderID = pi.PurchaseOrderID JOIN Materials m ON m.MaterialID = pi.MaterialID;
+
+CREATE FUNCTION sp_Orders_InsertProposalHeader(TypeID varchar, Description varchar, CustomerID int, ContactID int, AddressID int,
+    Tax float8, DateDue timestamp, DateCreated timestamp, modStateID int, UserID varchar, CostCalculator varchar) RETURNS int LANGUAGE sql AS $$
+    INSERT INTO Orders (TypeID, Description, CustomerID, ContactID, AddressID, Tax, DateDue, DateCreated, modStateID, UserID, CostCalculator)
+    VALUES ($1, $2, $3, $4, $5, $6, $7, $8, $9, $10, $11) RETURNING OrderID
+$$;
+
+CREATE FUNCTION sp_Orders_InsertProposedOrderItems(OrderID int, ProductID int, Quantity int, DateRequired timestamp, modStateID int)
+RETURNS void LANGUAGE sql AS $$
+    INSERT INTO OrderItems (OrderID, ProductID, Quantity, DateRequired, modStateID) VALUES ($1, $2, $3, $4, $5)
+$$;
+
+-- The order's job, with a task for each item: its product's labour hours for the quantity.
+CREATE FUNCTION sp_CreateJobsAndTasksFromOrder(OrderID int, CurrentUser varchar) RETURNS int LANGUAGE sql AS $$
+    WITH job AS (
+        INSERT INTO Jobs (OrderID, Name, Description, CreatedBy)
+        SELECT o.OrderID, 'Order ' + CAST(o.OrderID AS varchar), o.Description, $2 FROM Orders o WHERE o.OrderID = $1
+        RETURNING JobID
+    ), tasks AS (
+        INSERT INTO Tasks (TypeID, Name, Description, DueDate, Hours, JobID)
+        SELECT 1, p.Name, CAST(i.Quantity AS varchar) + ' x ' + p.Name, i.DateRequired, p.LabourHours * i.Quantity, job.JobID
+        FROM OrderItems i JOIN Products p ON p.ProductID = i.ProductID CROSS JOIN job WHERE i.OrderID = $1
+    )
+    SELECT JobID FROM job
+$$;
+
+-- The job's purchase orders, one for each supplier of the order's materials; returns their count.
+CREATE FUNCTION sp_MaterializeOrder(OrderID int, CurrentUser varchar, JobID int) RETURNS int LANGUAGE plpgsql AS $$
+DECLARE
+    pos int;
+BEGIN
+    INSERT INTO PurchaseOrder (Type, DateCreated, SupplierID, JobID, modStateID, RequestedBy)
+    SELECT DISTINCT 'PO', localtimestamp, m.SupplierID, $3, 1, $2
+    FROM OrderItems i JOIN ProductMaterials pm ON pm.ProductID = i.ProductID JOIN Materials m ON m.MaterialID = pm.MaterialID
+    WHERE i.OrderID = $1 AND m.SupplierID IS NOT NULL;
+    GET DIAGNOSTICS pos = ROW_COUNT;
+    INSERT INTO POItems (PurchaseOrderID, MaterialID, Qty, RegularPrice, JobID, DateRequired, modStateID)
+    SELECT po.PurchaseOrderID, m.MaterialID, SUM(pm.Quantity * i.Quantity), m.UnitCost, $3, MIN(i.DateRequired), 1
+    FROM OrderItems i JOIN ProductMaterials pm ON pm.ProductID = i.ProductID JOIN Materials m ON m.MaterialID = pm.MaterialID
+        JOIN PurchaseOrder po ON po.JobID = $3 AND po.SupplierID = m.SupplierID
+    WHERE i.OrderID = $1
+    GROUP BY po.PurchaseOrderID, m.MaterialID, m.UnitCost;
+    RETURN pos;
+END $$;
+
+CREATE FUNCTION sp_Orders_GetRelatedJobID(OrderID int, OUT JobID int) LANGUAGE sql AS $$
+    SELECT j.JobID FROM Jobs j WHERE j.OrderID = $1 ORDER BY j.JobID DESC LIMIT 1
+$$;
+
+CREATE FUNCTION sp_Orders_UpdatePOItemCost(PurchaseOrderID int, sku varchar, RegularPrice numeric, DateAvailable timestamp)
+RETURNS void LANGUAGE sql AS $$
+    UPDATE POItems pi SET RegularPrice = $3, DateAvailable = $4
+    FROM Materials m WHERE m.MaterialID = pi.MaterialID AND pi.PurchaseOrderID = $1 AND m.sku = $2
+$$;
+
+CREATE FUNCTION sp_Orders_ConfirmOrder(OrderID int) RETURNS void LANGUAGE plpgsql AS $$
+BEGIN
+    UPDATE Orders o SET modStateID = 10 WHERE o.OrderID = $1;
+    IF NOT FOUND THEN RAISE EXCEPTION 'Order % does not exist', $1; END IF;
+    UPDATE OrderItems i SET modStateID = 10 WHERE i.OrderID = $1;
+END $$;
+
+-- An item's prices from the cost of its materials for its quantity, with the product's profit
+-- percentages: the purchase orders' item prices, or the materials' own costs.
+CREATE FUNCTION sp_Orders_SetOrderItemPrices(OrderID int, FromPOItems boolean) RETURNS void LANGUAGE sql AS $$
+    UPDATE OrderItems i
+    SET CostPrice = c.Cost,
+        WholesalePrice = round(c.Cost * (1 + coalesce(p.WholesaleProfitPercentage, 0) / 100)::numeric, 4),
+        RetailPrice = round(c.Cost * (1 + coalesce(p.RetailProfitPercentage, 0) / 100)::numeric, 4)
+    FROM (SELECT oi.OrderItemID,
+                 SUM(pm.Quantity * oi.Quantity * CASE WHEN $2 THEN pi.RegularPrice ELSE m.UnitCost END) AS Cost
+          FROM OrderItems oi JOIN ProductMaterials pm ON pm.ProductID = oi.ProductID
+              JOIN Materials m ON m.MaterialID = pm.MaterialID
+              LEFT JOIN (POItems pi JOIN PurchaseOrder po ON po.PurchaseOrderID = pi.PurchaseOrderID
+                         JOIN Jobs j ON j.JobID = po.JobID) ON j.OrderID = oi.OrderID AND pi.MaterialID = pm.MaterialID
+          WHERE oi.OrderID = $1
+          GROUP BY oi.OrderItemID) c, Products p
+    WHERE i.OrderItemID = c.OrderItemID AND p.ProductID = i.ProductID
+$$;
+
+CREATE FUNCTION sp_Orders_UpdateOrderCost_POItemCost(OrderID int) RETURNS void LANGUAGE sql AS $$
+    SELECT sp_Orders_SetOrderItemPrices($1, true)
+$$;
+
+CREATE FUNCTION sp_Orders_UpdateOrderCost_MaterialCost(OrderID int) RETURNS void LANGUAGE sql AS $$
+    SELECT sp_Orders_SetOrderItemPrices($1, false)
+$$;

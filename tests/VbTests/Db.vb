@@ -70,3 +70,29 @@ Public Module Fixtures
     End Function
 
 End Module
+
+''' <summary>
+''' A web method called as its users call it: SOAP 1.1 through the web host, at the address that
+''' the suite's configuration (003's fabConfig.xml) gives the service.
+''' </summary>
+Public Module Soap
+
+    Public Function Invoke(ByVal service As String, ByVal ns As String, ByVal method As String, ByVal ParamArray namesAndValues() As String) As String
+        Dim config As New XmlDocument
+        config.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XMLConfig", "fabConfig.xml"))
+        Dim url As String = config.SelectSingleNode("//Service[@Name='" & service & "']/@Url").Value
+        Dim body As String = ""
+        For i As Integer = 0 To namesAndValues.Length - 1 Step 2
+            body &= "<" & namesAndValues(i) & ">" & Security.SecurityElement.Escape(namesAndValues(i + 1)) & "</" & namesAndValues(i) & ">"
+        Next
+        Using client As New Net.WebClient
+            client.Headers(Net.HttpRequestHeader.ContentType) = "text/xml; charset=utf-8"
+            client.Headers("SOAPAction") = """" & ns & "/" & method & """"
+            Dim response As New XmlDocument
+            response.LoadXml(client.UploadString(url, "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" &
+                "<" & method & " xmlns=""" & ns & """>" & body & "</" & method & "></soap:Body></soap:Envelope>"))
+            Return response.GetElementsByTagName(method & "Result", ns)(0).InnerText
+        End Using
+    End Function
+
+End Module
