@@ -30,6 +30,13 @@ Public Module Db
         End Using
     End Function
 
+    ''' <summary>The named table of a service's XML answer.</summary>
+    Public Function Table(ByVal xml As String, ByVal name As String) As DataTable
+        Dim ds As New DataSet
+        ds.ReadXml(New StringReader(xml))
+        Return ds.Tables(name)
+    End Function
+
     ''' <summary>A key no other test uses, at most ten characters long.</summary>
     Public Function NewKey(ByVal prefix As String) As String
         Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10 - prefix.Length)

@@ -51,12 +51,6 @@ Public Class DorvoTorTests
         Return Db.Query(ops, "SELECT pi." & column & " FROM POItems pi JOIN Materials m ON m.MaterialID = pi.MaterialID WHERE pi.PurchaseOrderID = @p0 AND m.sku = @p1", PurchaseOrder(order), sku)
     End Function
 
-    Private Shared Function Items(ByVal xml As String) As DataTable
-        Dim ds As New DataSet
-        ds.ReadXml(New StringReader(xml))
-        Return ds.Tables("OrderItems")
-    End Function
-
     <Fact>
     Public Sub OrderFurnitureMakesTheOrderJobAndPurchaseOrderPricedByTheSupplier()
         Dim order As Integer = OrderFurniture()
@@ -79,7 +73,7 @@ Public Class DorvoTorTests
     <Fact>
     Public Sub UpdatedOrderItemsPricesTheItemsFromMaterialCosts()
         Dim order As Integer = OrderFurniture()
-        Dim item As DataRow = Items(service.UpdatedOrderItems(order, False)).Rows(0)
+        Dim item As DataRow = Db.Table(service.UpdatedOrderItems(order, False), "OrderItems").Rows(0)
         ' 3 cabinets of 2 boards at 2.50 and a hinge at 6, with 50 % and 100 % profit
         Assert.Equal(33D, CDec(item("CostPrice")))
         Assert.Equal(49.5D, CDec(item("WholesalePrice")))
@@ -91,7 +85,7 @@ Public Class DorvoTorTests
         Dim order As Integer = OrderFurniture()
         Db.Query(supplierDb, "UPDATE Items SET UnitCost = 4 WHERE sku = @p0", board)
 
-        Dim item As DataRow = Items(Soap.Invoke("wsDorvoTor", ServiceNamespace, "UpdatedOrderItems", "iOrderID", order.ToString(), "bUsePOData", "true")).Rows(0)
+        Dim item As DataRow = Db.Table(Soap.Invoke("wsDorvoTor", ServiceNamespace, "UpdatedOrderItems", "iOrderID", order.ToString(), "bUsePOData", "true"), "OrderItems").Rows(0)
 
         Assert.Equal(4D, CDec(PoItem(order, board, "RegularPrice")))
         Dim orderAtSupplier As Integer = CInt(Db.Query(supplierDb, "SELECT OrderID FROM MaterialOrders WHERE CustomerID = @p0", atSupplier))

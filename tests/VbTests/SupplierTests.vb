@@ -21,15 +21,9 @@ Public Class SupplierTests
                "<MaterialOrderItems><sku>" & skuLow & "</sku><Qty>" & qtyLow & "</Qty></MaterialOrderItems></MaterialOrder>"
     End Function
 
-    Private Shared Function Items(ByVal xml As String) As DataTable
-        Dim ds As New DataSet
-        ds.ReadXml(New StringReader(xml))
-        Return ds.Tables("MaterialOrderItems")
-    End Function
-
     <Fact>
     Public Sub ProposeMaterialOrderPricesDatesStoresAndDecrementsStock()
-        Dim rows As DataTable = Items(New fabSupplier.ProcessMaterialOrder().ProposeMaterialOrder(customer, "PO1", Detail(4, 3)))
+        Dim rows As DataTable = Db.Table(New fabSupplier.ProcessMaterialOrder().ProposeMaterialOrder(customer, "PO1", Detail(4, 3)), "MaterialOrderItems")
 
         Assert.Equal(2.5, CDbl(rows.Rows(0)("UnitCost")))
         Assert.Equal(10.0, CDbl(rows.Rows(0)("LineItemCost")))
@@ -82,7 +76,7 @@ Public Class SupplierTests
         service.ProposeMaterialOrder(customer, "PO3", Detail(2, 1))
         Db.Query(conn, "UPDATE Items SET UnitCost = 3 WHERE sku = @p0", skuInStock)
 
-        Dim rows As DataTable = Items(service.UpdateMaterialOrder(customer, "PO3", Detail(7, 1)))
+        Dim rows As DataTable = Db.Table(service.UpdateMaterialOrder(customer, "PO3", Detail(7, 1)), "MaterialOrderItems")
         Assert.Equal(3.0, CDbl(rows.Rows(0)("UnitCost")))
         Assert.Equal(21.0, CDbl(rows.Rows(0)("LineItemCost")))
         Dim orderId As Integer = CInt(Db.Query(conn, "SELECT OrderID FROM MaterialOrders WHERE CustomerID = @p0 AND RelatedCustOrderID = 'PO3'", customer))
