@@ -40,6 +40,7 @@ Public Class frmMain
     Private Sub btnRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRefresh.Click
         ' Clear empties both tables so the fills reload them rather than add to rows already
         ' loaded.
+        grdOrders.NavigateBack()
         dsOrders.Clear()
         sdaOrders.Fill(dsOrders)
         sdaOrderItems.Fill(dsOrders)

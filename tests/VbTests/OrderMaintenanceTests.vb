@@ -71,10 +71,14 @@ Public Class OrderMaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub RefreshOrdersReloadsWithoutDoubling()
+    Public Sub RefreshOrdersFromAnOrdersItemsReloadsWithoutDoubling()
         main.Show()
         AddOrder("R2", 1)
+        Dim grid As DataGrid = CType(main.Controls.Find("grdOrders", True)(0), DataGrid)
+        grid.NavigateTo(Orders().Tables("MaterialOrders").Rows.IndexOf(OurOrders()(0)), "MaterialOrdersMaterialOrderItems")
         Click(main, "btnRefresh")
+        grid.Refresh()
+        Application.DoEvents()
         Assert.Equal(2, OurOrders().Length)
         Dim all As DataTable = Orders().Tables("MaterialOrders")
         Assert.Equal(all.Rows.Count, all.DefaultView.ToTable(True, "OrderID").Rows.Count)
