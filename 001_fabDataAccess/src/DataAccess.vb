@@ -41,6 +41,7 @@ Public Class DataAccess
     ' server.
     rk = Registry.LocalMachine.OpenSubKey("Software\Fenvilor International, Inc.\General.NET", False)
     Dim sr As String = CStr(rk.GetValue("Server Name"))
+    rk.Close()
     ' Only the data source varies; e.g. a registry value FAB01 yields "data source=FAB01;initial
     ' catalog=FabOperations;...".
     Dim connStr As String = "data source=" & sr & ";initial catalog=FabOperations;persist security info=False;user id=fabAdmin;password=<password>;workstation id=WORKSTATION.EXAMPLE;packet size=4096"

@@ -41,6 +41,7 @@ Public Class DataLists
     Dim xmlDocument As New XmlDocument()
 
     da.Fill(ds, "ExpenseTypeDetails")
+    connFabOps.Close()
     ds.DataSetName = "ExpenseTypes"
     xmlDocument.LoadXml(ds.GetXml())
 
@@ -55,6 +56,7 @@ Public Class DataLists
     Dim xmlDocument As New XmlDocument()
 
     da.Fill(ds, "ExpenseReportingJobDetails")
+    connFabOps.Close()
     ds.DataSetName = "ExpenseReportingJobs"
     xmlDocument.LoadXml(ds.GetXml())
 
@@ -69,6 +71,7 @@ Public Class DataLists
     Dim xmlDocument As New XmlDocument()
 
     da.Fill(ds, "ExpenseReportingTaskDetails")
+    connFabOps.Close()
     ds.DataSetName = "ExpenseReportingTasks"
     xmlDocument.LoadXml(ds.GetXml())
 

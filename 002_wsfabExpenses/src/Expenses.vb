@@ -5,6 +5,9 @@ Imports fabDataAccess
 Public Class Expenses
   Inherits DataAccess
 
+  ' The report header and its items are stored together or not at all.
+  Private trans As SqlTransaction
+
   Public Function SubmitExpenseReportDS(ByVal dsExpenseReport As DataSet) As Integer
 
     Dim index As Integer = 0
@@ -21,9 +24,11 @@ Public Class Expenses
 
     'create the expense report header record, first
     Dim iOutput As Integer
+    trans = connFabOps.BeginTransaction()
     Dim sqlprocInsertExpenseReport As New SqlCommand
     With sqlprocInsertExpenseReport
       .Connection = connFabOps
+      .Transaction = trans
       .CommandText = "sp_TERS_Insert_ExpenseReport"
       .CommandType = CommandType.StoredProcedure
       .Parameters.Add("@UserID", SqlDbType.VarChar, 20)
@@ -43,6 +48,8 @@ Public Class Expenses
       Try
         .ExecuteNonQuery()
       Catch objExp As Exception
+        trans.Rollback()
+        connFabOps.Close()
         Err.Raise(Err.Number, Err.Source, Err.Description)
       End Try
 
@@ -52,6 +59,8 @@ Public Class Expenses
     'then, create each item that's attached to the expense report header
     Dim intNewExpenseItemID As Integer
     intNewExpenseItemID = Me.InsertExpenseItems(dsExpenseReport, iOutput)
+    trans.Commit()
+    connFabOps.Close()
 
     Return (iOutput)
 
@@ -79,6 +88,7 @@ Public Class Expenses
       Dim sqlprocInsertExpenseItem As New SqlCommand
       With sqlprocInsertExpenseItem
         .Connection = connFabOps
+        .Transaction = trans
         .CommandText = "sp_TERS_Insert_NewExpenseReportItem"
         .CommandType = CommandType.StoredProcedure
         .Parameters.Add("@Report_ID", SqlDbType.Int)
@@ -102,6 +112,8 @@ Public Class Expenses
         Try
           .ExecuteNonQuery()
         Catch objExp As Exception
+          trans.Rollback()
+          connFabOps.Close()
           Err.Raise(Err.Number, Err.Source, Err.Description)
         End Try
 

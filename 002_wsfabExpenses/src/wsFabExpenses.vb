@@ -55,7 +55,7 @@ Public Class wsFabExpenses
     Dim nodeReader As New XmlNodeReader(xmlExpenseReportXMLDocument)
 
     Dim dsExpenseReport As New DataSet
-    dsExpenseReport.ReadXml(nodeReader)
+    dsExpenseReport.ReadXml(nodeReader, XmlReadMode.InferSchema)
     nodeReader.Close()
 
     Dim objExpenses As New Expenses()

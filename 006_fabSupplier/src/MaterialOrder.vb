@@ -78,7 +78,7 @@ Public Class MaterialOrder
         Try
             cmdSupplier.ExecuteNonQuery()
         Catch err As Exception
-            Return CInt("err")
+            Throw
         End Try
 
         '**********************************************************************************
@@ -117,6 +117,7 @@ Public Class MaterialOrder
 
         Try
             index = DataView.Find(objItem(0))
+            SearchSucceeded = index <> -1
         Catch
             SearchSucceeded = False
         End Try
@@ -219,7 +220,7 @@ Public Class MaterialOrder
             trans.Commit()
             Return True
         Catch ex As Exception
-            trans.Rollback("InsertItem")
+            If Not trans Is Nothing Then trans.Rollback("InsertItem")
             Return False
         End Try
     End Function
@@ -267,16 +268,18 @@ Public Class MaterialOrder
             sku = drItemLineItems("sku")
             qty = drItemLineItems("Qty")
             arrItemInStock = ItemInStock(datItems.Tables("Items"), sku)
+            'a sku the supplier doesn't hold comes back without cost or date
+            If arrItemInStock Is Nothing Then Continue For
 
             'Retrieve the values for quantity and cost from
             'the array returned by the ItemInStock Function
             stockamt = arrItemInStock(0)
             cost = arrItemInStock(1)
             If stockamt > qty Then
-                dteAvailable = Format(Today, strDateFormat)
+                dteAvailable = Today
                 IsOK = InsertOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             Else
-                dteAvailable = Format(GetNextDeliveryDate(datItems.Tables("Items"), CStr(sku)), strDateFormat)
+                dteAvailable = GetNextDeliveryDate(datItems.Tables("Items"), CStr(sku)).Date
                 IsOK = InsertOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             End If
 
@@ -333,7 +336,7 @@ Public Class MaterialOrder
             trans.Commit()
             Return True
         Catch ex As Exception
-            trans.Rollback("UpdateItem")
+            If Not trans Is Nothing Then trans.Rollback("UpdateItem")
             Return False
         End Try
     End Function
@@ -381,16 +384,18 @@ Public Class MaterialOrder
             sku = drItemLineItems("sku")
             qty = drItemLineItems("Qty")
             arrItemInStock = ItemInStock(datItems.Tables("Items"), sku)
+            'a sku the supplier doesn't hold comes back without cost or date
+            If arrItemInStock Is Nothing Then Continue For
 
             'Retrieve the values for quantity and cost from
             'the array returned by the ItemInStock Function
             stockamt = arrItemInStock(0)
             cost = arrItemInStock(1)
             If stockamt > qty Then
-                dteAvailable = Format(Today, strDateFormat)
+                dteAvailable = Today
                 IsOK = UpdateOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             Else
-                dteAvailable = Format(GetNextDeliveryDate(datItems.Tables("Items"), CStr(sku)), strDateFormat)
+                dteAvailable = GetNextDeliveryDate(datItems.Tables("Items"), CStr(sku)).Date
                 IsOK = UpdateOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             End If
 

@@ -32,6 +32,7 @@ Public Class Materials
         blnFillData = True
 
         datAdapterMaterials.Fill(dtsMaterialsList)
+        connFabSupplier.Close()
 
         'name of the dataset
         dtsMaterialsList.DataSetName = "MaterialsList"

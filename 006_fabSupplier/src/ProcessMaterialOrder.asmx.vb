@@ -44,6 +44,7 @@ Public Class ProcessMaterialOrder
 
         'creates an XML Document to load the data from the XML string that is passed in and to be used with the data object to pass to the proposal logic.
         Dim dsMaterialOrder As XmlDataDocument = New XmlDataDocument
+        dsMaterialOrder.XmlResolver = Nothing
         dsMaterialOrder.LoadXml(strDetailXML)
 
         Dim sysMaterialOrder As MaterialOrder = New MaterialOrder
@@ -92,6 +93,7 @@ Public Class ProcessMaterialOrder
         Dim xmlMaterialOrderResponse As XmlDataDocument
 
         Dim dsMaterialOrder As XmlDataDocument = New XmlDataDocument
+        dsMaterialOrder.XmlResolver = Nothing
         dsMaterialOrder.LoadXml(strDetailXML)
 
         sysMaterialOrder = New MaterialOrder

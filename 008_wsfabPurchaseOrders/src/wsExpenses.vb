@@ -74,7 +74,7 @@ Public Class wsFabExpenses
         Dim objReader As New XmlNodeReader(objExpenseReport)
 
         oldsSubmitExpenseReport = New DataSet()
-        oldsSubmitExpenseReport.ReadXml(objReader)
+        oldsSubmitExpenseReport.ReadXml(objReader, XmlReadMode.InferSchema)
         objReader.Close()
 
         'Check to see if an expense report XML was passed in or we
@@ -119,7 +119,7 @@ Public Class wsFabExpenses
         Dim objReader As New XmlNodeReader(objExpenseReport)
 
         dsSubmitExpenseReport = New DataSet()
-        dsSubmitExpenseReport.ReadXml(objReader)
+        dsSubmitExpenseReport.ReadXml(objReader, XmlReadMode.InferSchema)
         objReader.Close()
 
         objExpenses = New Expenses()
@@ -130,6 +130,9 @@ End Class
 
 Public Class Expenses
     Inherits DataAccess
+
+    'The report header and its items are stored together or not at all
+    Private trans As SqlClient.SqlTransaction
 
     Public Function SubmitExpenseReportDS(ByVal dsExpenseReport As DataSet) As Integer
         Dim iReportCounter As Integer = 0
@@ -174,9 +177,11 @@ Public Class Expenses
             Rows(iReportCounter).ItemArray(9)
 
         cmdSubmitExpenseReportDS = New SqlClient.SqlCommand
+        trans = connFabOps.BeginTransaction()
 
         With cmdSubmitExpenseReportDS
             .Connection = connFabOps
+            .Transaction = trans
             .CommandText = "sp_TERS_Insert_ExpenseReport"
             .CommandType = CommandType.StoredProcedure
 
@@ -210,6 +215,8 @@ Public Class Expenses
                 .ExecuteNonQuery()
             Catch exInsertNewExpenseReports As Exception
                 'if an error occurs send it back to the Calling income process
+                trans.Rollback()
+                connFabOps.Close()
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             End Try
 
@@ -220,6 +227,8 @@ Public Class Expenses
         iNumExpenseItems = _
             InsertExpenseItems(dsExpenseReport, _
             iNewExpenseID)
+        trans.Commit()
+        connFabOps.Close()
 
         Return iNewExpenseID
 
@@ -284,6 +293,7 @@ Public Class Expenses
 
             With cmdInsertExpenseItems
                 .Connection = connFabOps
+                .Transaction = trans
                 .CommandText = "sp_TERS_Insert_NewExpenseReportItem"
                 .CommandType = CommandType.StoredProcedure
 
@@ -320,6 +330,8 @@ Public Class Expenses
                     .ExecuteNonQuery()
                 Catch exInsertNewExpenseReportItems As Exception
                     'if an error occurs send it back to the Calling income process
+                    trans.Rollback()
+                    connFabOps.Close()
                     Err.Raise(Err.Number, Err.Source, Err.Description)
                 End Try
 

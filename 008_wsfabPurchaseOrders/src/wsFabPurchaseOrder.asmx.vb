@@ -50,10 +50,10 @@ Public Class wsFabPurchaseOrder
         xmldoc.LoadXml(strPO)
 
         Dim xmlHeaderdoc As New XmlDataDocument
-        xmlHeaderdoc.LoadXml(xmldoc.LastChild.SelectNodes("PurchaseOrderImportHeader").Item(0).OuterXml)
+        xmlHeaderdoc.LoadXml(xmldoc.DocumentElement.SelectNodes("PurchaseOrderImportHeader").Item(0).OuterXml)
 
         Dim xmlItemdoc As New XmlDataDocument
-        xmlItemdoc.LoadXml(xmldoc.LastChild.SelectNodes("PurchaseOrderImportDetail").Item(0).OuterXml)
+        xmlItemdoc.LoadXml(xmldoc.DocumentElement.SelectNodes("PurchaseOrderImportDetail").Item(0).OuterXml)
         'update DB with information
         fab = New PurchaseOrder
         Return fab.SubmitPO(xmlHeaderdoc, xmlItemdoc)

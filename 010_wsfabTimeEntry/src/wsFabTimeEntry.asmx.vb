@@ -107,11 +107,11 @@ Public Class Time
                 parm = .Parameters.Add("RETURN_VALUE", SqlDbType.Int)
                 parm.Direction = ParameterDirection.ReturnValue
 
-                .Parameters("@TaskID").Value = strReportingUnitID
+                .Parameters("@TaskID").Value = strTaskID
                 .Parameters("@UserID").Value = strEmployeeID
                 .Parameters("@StartTime").Value = strStartTime
                 .Parameters("@EndTime").Value = strEndTime
-                .Parameters("@Notes").Value = strFileName
+                .Parameters("@Notes").Value = strNotes
                 .Parameters("@FileName").Value = strNewFileName
                 .Parameters("@ApprovedBy").Value = ""
                 .Parameters("@DateApproved").Value = System.DBNull.Value

@@ -10,6 +10,7 @@ Public Class RegistryData
     Get
       Dim rk As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Fenvilor International, Inc.\General.NET", False)
       Dim sr As String = CStr(rk.GetValue("Server Name"))
+      rk.Close()
       Return "data source=" & sr & ";initial catalog=FabSupplier;persist security info=False;user id=fabAdmin;password=<password>;workstation id=WORKSTATION.EXAMPLE;packet size=4096"
     End Get
   End Property

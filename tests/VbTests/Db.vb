@@ -37,6 +37,16 @@ Public Module Db
         Return ds.Tables(name)
     End Function
 
+    ''' <summary>
+    ''' Connections this machine holds open to the SQL Server stand-in, pooled ones included;
+    ''' emptyPools first closes those that this process's pools hold unused.
+    ''' </summary>
+    Public Function SqlSessions(Optional ByVal emptyPools As Boolean = False) As Integer
+        If emptyPools Then SqlConnection.ClearAllPools()
+        Return {"/proc/net/tcp", "/proc/net/tcp6"}.Sum(Function(f) File.ReadLines(f).Skip(1).
+            Select(Function(l) l.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)).Count(Function(c) c(2).EndsWith(":0599") AndAlso c(3) = "01"))
+    End Function
+
     ''' <summary>A key no other test uses, at most ten characters long.</summary>
     Public Function NewKey(ByVal prefix As String) As String
         Return prefix & Guid.NewGuid().ToString("N").Substring(0, 10 - prefix.Length)

@@ -8,12 +8,12 @@ Public Class OperationsTests
     Private ReadOnly job As Integer = Fixtures.NewJob(conn)
     Private ReadOnly task As Integer = Fixtures.NewTask(conn, job)
 
-    Private Function ExpenseReport() As String
+    Private Function ExpenseReport(Optional ByVal taxiJob As Object = Nothing) As String
         Dim item As String = "<Expense><UserID>" & user & "</UserID><ReportDate>2026-03-01</ReportDate><SubmitDate>2026-03-02</SubmitDate>" &
-            "<DateIncurred>2026-02-27</DateIncurred><Description>{0}</Description><JobID>" & job & "</JobID><TaskID>" & task & "</TaskID>" &
+            "<DateIncurred>2026-02-27</DateIncurred><Description>{0}</Description><JobID>{2}</JobID><TaskID>" & task & "</TaskID>" &
             "<Billable>true</Billable><Amount>{1}</Amount><Notes>Client visit</Notes></Expense>"
         Return "<ExpenseEntry><ExpenseReport><ReportName>March</ReportName><Expenses>" &
-            String.Format(item, "Train fare", "12.50") & String.Format(item, "Taxi", "8") & "</Expenses></ExpenseReport></ExpenseEntry>"
+            String.Format(item, "Train fare", "12.50", job) & String.Format(item, "Taxi", "8", If(taxiJob, job)) & "</Expenses></ExpenseReport></ExpenseEntry>"
     End Function
 
     Private Sub AssertExpenseReportStored(ByVal reportId As Integer)
@@ -35,8 +35,17 @@ Public Class OperationsTests
     End Sub
 
     <Fact>
+    Public Sub AnExpenseReportWithAFailingItemStoresNothing()
+        Dim missingJob As Integer = job + 100000
+        Assert.ThrowsAny(Of Exception)(Function() New wsfabExpenses.wsFabExpenses().SubmitExpenseReport(ExpenseReport(missingJob)))
+        Assert.ThrowsAny(Of Exception)(Function() New wsfabPurchaseOrders.wsFabExpenses().SubmitExpenseReport(ExpenseReport(missingJob)))
+        Assert.Equal(0, CInt(Db.Query(conn, "SELECT COUNT(*) FROM ExpenseReports WHERE UserID = @p0", user)))
+    End Sub
+
+    <Fact>
     Public Sub ExpenseListsHoldTypesJobsAndTasks()
         Dim service As New wsfabExpenses.wsFabExpenses()
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         Dim types As XmlDocument = service.ExpenseTypes()
         Assert.Equal("ExpenseTypes", types.DocumentElement.Name)
         Assert.NotNull(types.SelectSingleNode("/ExpenseTypes/ExpenseTypeDetails[ETD='Travel']"))
@@ -44,12 +53,14 @@ Public Class OperationsTests
         Assert.NotNull(service.ExpenseReportingJobs().SelectSingleNode("/ExpenseReportingJobs/ExpenseReportingJobDetails[J='" & job & " - " & jobName & "']"))
         Dim taskName As String = CStr(Db.Query(conn, "SELECT Name FROM Tasks WHERE TaskID = @p0", task))
         Assert.NotNull(service.ExpenseReportingTasks().SelectSingleNode("/ExpenseReportingTasks/ExpenseReportingTaskDetails[T='" & taskName & " (Job - " & job & ")']"))
+        ' each list gives its connection back to the pool for the next one
+        Assert.InRange(Db.SqlSessions(), 0, sessions + 1)
     End Sub
 
     <Fact>
     Public Sub SubmitTimeReportStoresEachEntry()
-        Dim entry As String = "<TimeEntry><EmployeeID>" & user & "</EmployeeID><TaskID>0</TaskID><ReportingUnitID>" & task & "</ReportingUnitID>" &
-            "<Notes>-</Notes><StartTime>2026-03-03 08:00</StartTime><EndTime>2026-03-03 {0}:00</EndTime><FileName>{1}</FileName></TimeEntry>"
+        Dim entry As String = "<TimeEntry><EmployeeID>" & user & "</EmployeeID><TaskID>" & task & "</TaskID><ReportingUnitID>7</ReportingUnitID>" &
+            "<Notes>{1}</Notes><StartTime>2026-03-03 08:00</StartTime><EndTime>2026-03-03 {0}:00</EndTime><FileName>week10.xml</FileName></TimeEntry>"
         Dim xml As String = "<TimeReport><Week><Number>10</Number><Entries>" & String.Format(entry, "12", "Cutting") &
             String.Format(entry, "16", "Assembly") & "</Entries></Week></TimeReport>"
 

@@ -23,7 +23,15 @@ Public Class SupplierTests
 
     <Fact>
     Public Sub ProposeMaterialOrderPricesDatesStoresAndDecrementsStock()
-        Dim rows As DataTable = Db.Table(New fabSupplier.ProcessMaterialOrder().ProposeMaterialOrder(customer, "PO1", Detail(4, 3)), "MaterialOrderItems")
+        ' a server that writes the day before the month dates the items the same
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Dim rows As DataTable
+        Try
+            rows = Db.Table(New fabSupplier.ProcessMaterialOrder().ProposeMaterialOrder(customer, "PO1", Detail(4, 3)), "MaterialOrderItems")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
 
         Assert.Equal(2.5, CDbl(rows.Rows(0)("UnitCost")))
         Assert.Equal(10.0, CDbl(rows.Rows(0)("LineItemCost")))
@@ -39,6 +47,17 @@ Public Class SupplierTests
     End Sub
 
     <Fact>
+    Public Sub ProposeMaterialOrderPricesTheItemsItHoldsAndLeavesAnUnknownSkuUnpriced()
+        Dim withUnknown As String = Detail(4, 3).Replace("<sku>" & skuLow & "</sku>", "<sku>NOSUCHSKU</sku>")
+        Dim rows As DataTable = Db.Table(New fabSupplier.ProcessMaterialOrder().ProposeMaterialOrder(customer, "PO4", withUnknown), "MaterialOrderItems")
+
+        Assert.Equal(10.0, CDbl(rows.Rows(0)("LineItemCost")))
+        Assert.True(rows.Rows(1).IsNull("UnitCost"))
+        Dim orderId As Integer = CInt(Db.Query(conn, "SELECT OrderID FROM MaterialOrders WHERE CustomerID = @p0 AND RelatedCustOrderID = 'PO4'", customer))
+        Assert.Equal(1, CInt(Db.Query(conn, "SELECT COUNT(*) FROM MaterialOrderItems WHERE OrderID = @p0", orderId)))
+    End Sub
+
+    <Fact>
     Public Sub ProposeMaterialOrderForACustomerWithoutAddressGivesErr()
         Dim unknown As String = Db.NewKey("X")
         Assert.Equal("err", New fabSupplier.ProcessMaterialOrder().ProposeMaterialOrder(unknown, "PO1", Detail(1, 1)))
@@ -47,6 +66,7 @@ Public Class SupplierTests
 
     <Fact>
     Public Sub MaterialsListAndMaterialsListXMLHoldEveryItem()
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         Dim doc As XmlDocument = New fabSupplier.ProcessMaterialOrder().MaterialsListXML()
         Assert.Equal("MaterialsList", doc.DocumentElement.Name)
         Dim item As XmlNode = doc.SelectSingleNode("/MaterialsList/MaterialListItem[sku='" & skuInStock & "']")
@@ -57,6 +77,8 @@ Public Class SupplierTests
         Dim parsed As New XmlDocument
         parsed.LoadXml(text)
         Assert.NotNull(parsed.SelectSingleNode("/MaterialsList/MaterialListItem[sku='" & skuLow & "']/NextDeliveryDate"))
+        ' the second list reuses the first one's connection
+        Assert.InRange(Db.SqlSessions(), 0, sessions + 1)
     End Sub
 
     <Fact>
