@@ -85,6 +85,7 @@ Public Class Materials
         Catch exInvMeterCount As Exception
             UpdateMaterialsCostByPercentage = False
         End Try
+        Me.connFabSupplier.Close()
 
     End Function
 

@@ -34,9 +34,13 @@ Public Class frmMaterialDetails
         Dim objMaterials As New Materials
         Dim bExecuted As Boolean
 
-        ' CDbl throws on text that isn't a number, and an unchecked Increase option means a
-        ' decrease.
-        bExecuted = objMaterials.UpdateMaterialsCostByPercentage(CDbl(Me.txtPcentChange.Text), Me.optIncrease.Checked)
+        ' Text that isn't a number is shown as a message and changes nothing, and an unchecked
+        ' Increase option means a decrease.
+        Try
+            bExecuted = objMaterials.UpdateMaterialsCostByPercentage(CDbl(Me.txtPcentChange.Text), Me.optIncrease.Checked)
+        Catch oe As InvalidCastException
+            MsgBox(oe.Message)
+        End Try
         If bExecuted Then
             'Clear the display and refill the data grids after an update.
             Me.dsMaterials.Clear()
@@ -47,7 +51,12 @@ Public Class frmMaterialDetails
 
     Private Sub btnUpdateServer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdateServer.Click
         ' The update and delete commands match every original column value, so a row changed
-        ' elsewhere since loading makes Update throw DBConcurrencyException.
-        Me.sdaMaterials.Update(Me.dsMaterials)
+        ' elsewhere since loading makes Update throw DBConcurrencyException; it is shown as a
+        ' message and the edits not yet saved stay in the grid.
+        Try
+            Me.sdaMaterials.Update(Me.dsMaterials)
+        Catch oe As DBConcurrencyException
+            MsgBox(oe.Message)
+        End Try
     End Sub
 End Class

@@ -31,8 +31,7 @@ Public Class Order
 
     Private miOrderID As Integer
     ''' <summary>
-    ''' CreateTentativeJob declares a local of the same name that hides this field, so the job ID it
-    ''' returns is not stored here.
+    ''' The job ID that CreateTentativeJob returns, which RelatedJob gives back.
     ''' </summary>
     Private iJobID As Integer
 
@@ -325,6 +324,7 @@ Public Class Order
             Err.Raise(Err.Number, Err.Source, Err.Description)
         End Try
         iJobID = CInt(theCommand.Parameters("RETURN_VALUE").Value)
+        Me.iJobID = iJobID
         Return iJobID
 
     End Function
@@ -398,15 +398,15 @@ Public Class Order
     ''' </summary>
     Public Function UpdateOrderDetails(ByVal bFromPOData As Boolean) As Boolean
 
-        UpdateOrderCostData(miOrderID, bFromPOData)
+        UpdateOrderDetails = UpdateOrderCostData(miOrderID, bFromPOData)
         GetOrderDetails()
 
     End Function
 
     Public Function UpdateOrderDetails(ByVal iOrderID As Integer, ByVal bFromPOData As Boolean) As Boolean
 
-        UpdateOrderCostData(iOrderID, bFromPOData)
-        GetOrderDetails()
+        UpdateOrderDetails = UpdateOrderCostData(iOrderID, bFromPOData)
+        OrderID = iOrderID
 
     End Function
 

@@ -74,6 +74,7 @@ Public Class DorvoTorTests
     Public Sub UpdatedOrderItemsPricesTheItemsFromMaterialCosts()
         Dim order As Integer = OrderFurniture()
         Dim item As DataRow = Db.Table(service.UpdatedOrderItems(order, False), "OrderItems").Rows(0)
+        Assert.True(New dorvoTor.Order().UpdateOrderDetails(order, False))
         ' 3 cabinets of 2 boards at 2.50 and a hinge at 6, with 50 % and 100 % profit
         Assert.Equal(33D, CDec(item("CostPrice")))
         Assert.Equal(49.5D, CDec(item("WholesalePrice")))

@@ -53,6 +53,22 @@ Public Class OrderMaintenanceTests
         CType(frm.Controls.Find(button, True)(0), Button).PerformClick()
     End Sub
 
+    ''' <summary>Clicks the button and closes the message box it shows; False when it shows none.</summary>
+    Private Shared Function ClickForMessage(ByVal frm As Form, ByVal button As String) As Boolean
+        Dim shown As Boolean = False
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList()
+                                       shown = True
+                                       box.Close()
+                                   Next
+                               End Sub
+        timer.Start()
+        Click(frm, button)
+        timer.Dispose()
+        Return shown
+    End Function
+
     Private Function Cost() As Decimal
         Return CDec(Db.Query(conn, "SELECT UnitCost FROM Items WHERE sku = @p0", sku))
     End Function
@@ -107,19 +123,21 @@ Public Class OrderMaintenanceTests
     End Sub
 
     <Fact>
-    Public Sub UpdateServerOnARowChangedSinceLoadingThrows()
+    Public Sub UpdateServerOnARowChangedSinceLoadingShowsAMessageAndKeepsTheEdit()
         main.Show()
         Dim frm As Form = OpenMaterials()
         Db.Query(conn, "UPDATE Items SET StockAmount = 39 WHERE sku = @p0", sku)
         Items(frm).Select("sku = '" & sku & "'").Single()("UnitCost") = 1D
-        Assert.Throws(Of DBConcurrencyException)(Sub() Click(frm, "btnUpdateServer"))
+        Assert.True(ClickForMessage(frm, "btnUpdateServer"))
         Assert.Equal(8D, Cost())
+        Assert.Equal(DataRowState.Modified, Items(frm).Select("sku = '" & sku & "'").Single().RowState)
     End Sub
 
     <Fact>
     Public Sub ExecuteMaterialCostChangeRaisesOrLowersEveryCostAndReloads()
         main.Show()
         Dim frm As Form = OpenMaterials()
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         frm.Controls.Find("txtPcentChange", True)(0).Text = "25"
         Click(frm, "btnExecCostChange")
         Assert.Equal(10D, Cost())
@@ -129,6 +147,17 @@ Public Class OrderMaintenanceTests
         frm.Controls.Find("txtPcentChange", True)(0).Text = "10"
         Click(frm, "btnExecCostChange")
         Assert.Equal(9D, Cost())
+        ' each change gives its connection back to the pool for the next one
+        Assert.InRange(Db.SqlSessions(), 0, sessions + 1)
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteMaterialCostChangeOnTextThatIsNoNumberShowsAMessageAndChangesNothing()
+        main.Show()
+        Dim frm As Form = OpenMaterials()
+        frm.Controls.Find("txtPcentChange", True)(0).Text = "ten"
+        Assert.True(ClickForMessage(frm, "btnExecCostChange"))
+        Assert.Equal(8D, Cost())
     End Sub
 
     <Fact>
