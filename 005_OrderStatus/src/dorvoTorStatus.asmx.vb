@@ -223,6 +223,7 @@ Public Class OrderDetails
 	Public Sub New(ByVal iOrderID As Integer)
 		InitDB()
 		OrderID = iOrderID
+		connFabOps.Close()
 	End Sub
 
 

@@ -44,6 +44,7 @@ Public Class MaterialOrder
         Try
             cmdSupplier.ExecuteNonQuery()
         Catch err As Exception
+            connFabSupplier.Close()
             Return ("err")
         End Try
 
@@ -290,6 +291,7 @@ Public Class MaterialOrder
                 drItemLineItems.AcceptChanges()
             End If
         Next    'datarow object
+        connFabSupplier.Close()
 
         InsertMaterialOrderItems = New Xml.XmlDataDocument
         InsertMaterialOrderItems.LoadXml(dsDetails.GetXml())
@@ -406,6 +408,7 @@ Public Class MaterialOrder
                 drItemLineItems.AcceptChanges()
             End If
         Next    'datarow object
+        connFabSupplier.Close()
 
         UpdateMaterialOrderItems = New Xml.XmlDataDocument
         UpdateMaterialOrderItems.LoadXml(dsDetails.GetXml())
@@ -491,6 +494,7 @@ Public Class MaterialOrder
         'the sproc updates the order status from Placed to Confirmed
         'this does not check whether it was placed before
         ConfirmOrderState(strCustomerID, strRelatedOrderID)
+        connFabSupplier.Close()
 
         Return myXDD
 

@@ -129,6 +129,7 @@ Public Class Time
             strTimeItemIDs = strTimeItemIDs & intTimeID & ", "
 
         Next
+        connFabOps.Close()
 
         Return intTimeCount & " Items Added with the following IDs (" & strTimeItemIDs & ")"
 

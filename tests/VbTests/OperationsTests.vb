@@ -64,7 +64,9 @@ Public Class OperationsTests
         Dim xml As String = "<TimeReport><Week><Number>10</Number><Entries>" & String.Format(entry, "12", "Cutting") &
             String.Format(entry, "16", "Assembly") & "</Entries></Week></TimeReport>"
 
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         Dim result As String = New wsfabTimeEntry.wsFabTimeEntry().SubmitTimeReport(xml)
+        Assert.Equal(sessions, Db.SqlSessions(emptyPools:=True))
 
         Dim first As Integer = CInt(Db.Query(conn, "SELECT MIN(TimeID) FROM UserTaskTime WHERE UserID = @p0", user))
         Assert.Equal("2 Items Added with the following IDs (" & first & ", " & (first + 1) & ", )", result)
@@ -106,9 +108,11 @@ Public Class OperationsTests
     Public Sub OrderStatusGivesStatusCreatorAndPricingType()
         Dim order As Integer = Fixtures.NewOrder(conn, Fixtures.NewCustomer(conn), user)
         Dim service As New OrderStatus.wsOrderStatus()
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         Assert.Equal("Web Proposal", service.CurrentStatus(order))
         Assert.Equal(user & ";Ada Lovelace" & user, service.CreatorDetails(order))
         Assert.Equal("W;Wholesale", service.PricingType(order))
+        Assert.Equal(sessions, Db.SqlSessions(emptyPools:=True))
     End Sub
 
     <Fact>

@@ -84,9 +84,11 @@ Public Class SupplierTests
     <Fact>
     Public Sub ConfirmOrderReturnsTheItemsAndConfirmsTheOrder()
         Dim service As New fabSupplier.ProcessMaterialOrder()
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         service.ProposeMaterialOrder(customer, "PO2", Detail(5, 1))
         Dim doc As New XmlDocument
         doc.LoadXml(service.ConfirmOrder(customer, "PO2"))
+        Assert.Equal(sessions, Db.SqlSessions(emptyPools:=True))
         Assert.Equal(2, doc.SelectNodes("//Table").Count)
         Assert.Equal("5", doc.SelectSingleNode("//Table[ItemSKU='" & skuInStock & "']/Quantity").InnerText)
         Assert.Equal("C", CStr(Db.Query(conn, "SELECT OrderState FROM MaterialOrders WHERE CustomerID = @p0 AND RelatedCustOrderID = 'PO2'", customer)))
@@ -98,7 +100,9 @@ Public Class SupplierTests
         service.ProposeMaterialOrder(customer, "PO3", Detail(2, 1))
         Db.Query(conn, "UPDATE Items SET UnitCost = 3 WHERE sku = @p0", skuInStock)
 
+        Dim sessions As Integer = Db.SqlSessions(emptyPools:=True)
         Dim rows As DataTable = Db.Table(service.UpdateMaterialOrder(customer, "PO3", Detail(7, 1)), "MaterialOrderItems")
+        Assert.Equal(sessions, Db.SqlSessions(emptyPools:=True))
         Assert.Equal(3.0, CDbl(rows.Rows(0)("UnitCost")))
         Assert.Equal(21.0, CDbl(rows.Rows(0)("LineItemCost")))
         Dim orderId As Integer = CInt(Db.Query(conn, "SELECT OrderID FROM MaterialOrders WHERE CustomerID = @p0 AND RelatedCustOrderID = 'PO3'", customer))
