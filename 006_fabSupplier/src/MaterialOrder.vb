@@ -232,7 +232,6 @@ Public Class MaterialOrder
     '********************************************************************************************
     Private Function InsertMaterialOrderItems(ByVal xddOrderItems As XmlDataDocument, ByVal iOrderID As Integer) As XmlDataDocument
         Dim arrItemInStock As Array
-        Const strDateFormat As String = "MM/dd/yyyy"
         Dim sku As String
         Dim qty As Double
         Dim stockamt As Double
@@ -349,7 +348,6 @@ Public Class MaterialOrder
     '********************************************************************************************
     Private Function UpdateMaterialOrderItems(ByVal xddOrderItems As XmlDataDocument, ByVal iOrderID As Integer) As XmlDataDocument
         Dim arrItemInStock As Array
-        Const strDateFormat As String = "MM/dd/yyyy"
         Dim sku As String
         Dim qty As Double
         Dim stockamt As Double
