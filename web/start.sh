@@ -1,6 +1,6 @@
 #!/bin/bash
 # The web host: starts the database side (database/start.sh), then serves every web part at
-# http://127.0.0.1:8080/<part>/ (its folder's name without the number) through nginx and
+# http://127.0.0.1:8080/<part>/ (its folder's name) through nginx and
 # fastcgi-mono-server4. Runs until stopped: Ctrl-C, or kill "$(cat /tmp/fab-web.pid)".
 set -e
 cd "$(dirname "$0")/.."
@@ -11,10 +11,10 @@ if [ -f /tmp/fab-web.pid ]; then kill "$(cat /tmp/fab-web.pid)" 2>/dev/null || t
 nginx -c "$PWD/web/nginx.conf" -s quit 2>/dev/null || true
 sleep 1
 apps=""
-for site in 0*_*/src; do
+for site in */src; do
     [ -f $site/Global.asax ] || continue
     part=$(basename "$(dirname $site)")
-    apps="$apps,/${part#*_}:$PWD/$site"
+    apps="$apps,/$part:$PWD/$site"
 done
 nginx -c "$PWD/web/nginx.conf"
 MONO_IOMAP=all fastcgi-mono-server4 /applications=${apps#,} /socket=tcp:127.0.0.1:9000 &

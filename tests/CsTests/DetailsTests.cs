@@ -4,7 +4,7 @@ using Xunit;
 
 namespace CsTests
 {
-    /// <summary>007 fabDetails: customers, users and orders through wsfabDetails.</summary>
+    /// <summary>fabDetails: customers, users and orders through wsfabDetails.</summary>
     public class DetailsTests
     {
         readonly SqlConnection conn = Db.Operations();

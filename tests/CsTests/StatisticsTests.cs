@@ -5,7 +5,7 @@ using Xunit;
 
 namespace CsTests
 {
-    /// <summary>012 fabStatistics: order history and the sums over a period of days.</summary>
+    /// <summary>fabStatistics: order history and the sums over a period of days.</summary>
     public class StatisticsTests
     {
         readonly SqlConnection conn = Db.Operations();

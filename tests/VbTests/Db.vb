@@ -90,7 +90,7 @@ End Module
 
 ''' <summary>
 ''' A web method called as its users call it: SOAP 1.1 through the web host, at the address that
-''' the suite's configuration (003's fabConfig.xml) gives the service.
+''' the suite's configuration (wsFabConfiguration's fabConfig.xml) gives the service.
 ''' </summary>
 Public Module Soap
 

@@ -1,8 +1,8 @@
 Imports System.Xml.Xsl
 
 ''' <summary>
-''' 011 dorvoTor: furniture orders through wsDorvoTor. The jobs that reach the supplier (006) run
-''' in the web host, called over SOAP, so that 011's own Web.config points them at it. Each test makes its own customer, product, materials and "ws" supplier.
+''' dorvoTor: furniture orders through wsDorvoTor. The jobs that reach the supplier (fabSupplier) run
+''' in the web host, called over SOAP, so that dorvoTor's own Web.config points them at it. Each test makes its own customer, product, materials and "ws" supplier.
 ''' </summary>
 Public Class DorvoTorTests
 

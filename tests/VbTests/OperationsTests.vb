@@ -1,5 +1,5 @@
 ''' <summary>
-''' FabOperations, part 1: 002 and 008 expenses, 010 time entry, 008 purchase orders, 005 order status.
+''' FabOperations: wsfabExpenses and wsfabPurchaseOrders expenses, wsfabTimeEntry time entry, wsfabPurchaseOrders purchase orders, OrderStatus order status.
 ''' </summary>
 Public Class OperationsTests
 

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' 004 OrderMaintenance: frmMain and Maintain Materials on FabSupplier, driven through their own
+''' OrderMaintenance: frmMain and Maintain Materials on FabSupplier, driven through their own
 ''' buttons under Xvfb.
 ''' </summary>
 Public Class OrderMaintenanceTests

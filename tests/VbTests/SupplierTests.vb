@@ -1,5 +1,5 @@
 ''' <summary>
-''' 006 fabSupplier: the supplier's ProcessMaterialOrder service on FabSupplier.
+''' fabSupplier: the supplier's ProcessMaterialOrder service on FabSupplier.
 ''' </summary>
 Public Class SupplierTests
 
