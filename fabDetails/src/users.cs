@@ -21,7 +21,7 @@ namespace fabDetails {
             get { return this.GetUserDetails(strUserID);}
         }
 
-        public XmlDocument get_SalesUserDetails (string strUserID) {
+        public XmlDocument SalesUserDetails (string strUserID) {
             return this.GetSalesUserDetails(strUserID);
         }
 

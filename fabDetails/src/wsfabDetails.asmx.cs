@@ -112,7 +112,7 @@ namespace fabDetails
         public System.Xml.XmlDocument SalesUserDetail (string strUserID) {
 
             fabDetails.Users oUserList = new fabDetails.Users();
-            return oUserList.get_SalesUserDetails(strUserID);
+            return oUserList.SalesUserDetails(strUserID);
         }
 
 
@@ -120,7 +120,7 @@ namespace fabDetails
         public string SalesUserDetailAsString (string strUserID) {
 
             fabDetails.Users oUserList = new fabDetails.Users();
-            return oUserList.get_SalesUserDetails(strUserID).OuterXml;
+            return oUserList.SalesUserDetails(strUserID).OuterXml;
             
         }
 

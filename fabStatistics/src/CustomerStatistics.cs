@@ -31,13 +31,12 @@ namespace fabStatistics
 
 		
 		/// <summary>
-		/// GetCustomerRecordsRecords
+		/// GetCustomerOrders
 		/// </summary>
 		/// <returns></returns>
 		private IXmlSerializable GetCustomerOrders() 
         {
 
-			bool bReturn = false;
 			DataSet dsRet;
 
 			SqlDataAdapter oAdapter = 
@@ -45,7 +44,6 @@ namespace fabStatistics
 
             dsRet = new DataSet();
 
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "CustomerOrderHistory";
             dsRet.Tables[0].TableName="CustomerOrderHistoryItem";
@@ -54,7 +52,6 @@ namespace fabStatistics
         }
         public XmlDocument GetCustomers()
         {
-            bool bReturn = false;
             DataSet dsRet;
             string strSQLCommand = "Select * from vw_reporting_customerdetails";
             SqlDataAdapter oAdapter =
@@ -63,7 +60,6 @@ namespace fabStatistics
 			
 
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "Customers";
             dsRet.Tables[0].TableName="CustomerDetail";

@@ -9,7 +9,6 @@ namespace fabStatistics
     using System.Xml.Xsl;
     using System.Data.SqlClient;
 	using System.Web.Services;
-    using Microsoft.VisualBasic;
     using fabDataAccess;
 
     /// <summary>
@@ -23,16 +22,14 @@ namespace fabStatistics
         }
         public XmlDocument GetOrdersForPeriodOfDays(int iPeriod)
         {
-            bool bReturn = false;
             DataSet dsRet;
             SqlDataAdapter oAdapter =
                     new SqlDataAdapter("SELECT od.CustomerID, od.CustomerName, od.CostCalculator, cct.Description AS CostCalculatorDescription, SUM(od.TotalCostPrice) AS TotalCostPrice, SUM(od.TotalWholeSalePrice) AS TotalWholesalePrice, SUM(od.TotalRetailPrice) AS TotalRetailPrice FROM (SELECT * FROM vw_reporting_OrderDetails WHERE DateCreated > @DateFrom) od INNER JOIN CostCalculatorType cct ON od.CostCalculator COLLATE SQL_Latin1_General_CP1_CI_AS = cct.Type GROUP BY od.CustomerID, od.CustomerName, od.CostCalculator, cct.Description", connFabOps);
             XmlDataDocument oXMLDoc  = new XmlDataDocument();
 			            
             oAdapter.SelectCommand.Parameters.Add("@DateFrom", SqlDbType.SmallDateTime);
-            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateAndTime.Now.AddDays(checked(0-iPeriod));
+            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateTime.Now.AddDays(-iPeriod);
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";
@@ -41,16 +38,14 @@ namespace fabStatistics
         }
         public XmlDocument TotalOrdersForPeriodOfDays(int iPeriod)
         {
-            bool bReturn = false;
             DataSet dsRet;
             SqlDataAdapter oAdapter =
                 new SqlDataAdapter("SELECT CostCalculator, SUM(TotalCostPrice) AS TotalCostPrice, SUM(TotalWholeSalePrice) AS TotalWholesalePrice, SUM(TotalRetailPrice) AS TotalRetailPrice FROM (SELECT * FROM vw_reporting_OrderDetails WHERE DateCreated > @DateFrom) od GROUP BY CostCalculator ", connFabOps);
             XmlDataDocument oXMLDoc  = new XmlDataDocument();
 			            
             oAdapter.SelectCommand.Parameters.Add("@DateFrom", SqlDbType.SmallDateTime);
-            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateAndTime.Now.AddDays(checked(0-iPeriod));
+            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateTime.Now.AddDays(-iPeriod);
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";
@@ -59,16 +54,14 @@ namespace fabStatistics
         }
         public XmlDocument CountOfOrdersForPeriodOfDays(int iPeriod)
         {
-            bool bReturn = false;
             DataSet dsRet;
             SqlDataAdapter oAdapter =
                 new SqlDataAdapter("SELECT COUNT(OrderID) AS CountOfOrders FROM (SELECT * FROM vw_reporting_OrderDetails WHERE DateCreated > @DateFrom) od", connFabOps);
             XmlDataDocument oXMLDoc  = new XmlDataDocument();
 			            
             oAdapter.SelectCommand.Parameters.Add("@DateFrom", SqlDbType.SmallDateTime);
-            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateAndTime.Now.AddDays(checked(0-iPeriod));
+            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateTime.Now.AddDays(-iPeriod);
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";
@@ -77,14 +70,12 @@ namespace fabStatistics
         }
         public XmlDocument CountOfOrders()
         {
-            bool bReturn = false;
             DataSet dsRet;
             SqlDataAdapter oAdapter =
                 new SqlDataAdapter("SELECT COUNT(OrderID) AS CountOfOrders FROM (SELECT * FROM vw_reporting_OrderDetails) od", connFabOps);
             XmlDataDocument oXMLDoc  = new XmlDataDocument();
 			            
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";
@@ -93,7 +84,6 @@ namespace fabStatistics
         }
         public XmlDocument GetDetailedOrdersForPeriodOfDays(int iPeriod)
         {
-            bool bReturn = false;
             DataSet dsRet;
             SqlDataAdapter oAdapter =
                     new SqlDataAdapter("SELECT OrderID, Description, CustomerID, CustomerName, FirstName, LastName, FullName, Email, CostCalculator, TotalCostPrice, TotalWholeSalePrice, TotalRetailPrice , DateCreated FROM vw_reporting_OrderDetails WHERE (DateCreated > @DateFrom) ORDER BY DateCreated ", connFabOps);
@@ -101,9 +91,8 @@ namespace fabStatistics
 			
 			
             oAdapter.SelectCommand.Parameters.Add("@DateFrom", SqlDbType.SmallDateTime);
-            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateAndTime.Now.AddDays(checked(0-iPeriod));
+            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateTime.Now.AddDays(-iPeriod);
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";
@@ -112,7 +101,6 @@ namespace fabStatistics
         }
         public XmlDocument GetOrderDetailsForOrderNumber(int iOrderNum)
         {
-            bool bReturn = false;
             DataSet dsRet;
 
             SqlDataAdapter oAdapter =
@@ -123,7 +111,6 @@ namespace fabStatistics
             oAdapter.SelectCommand.Parameters["@OrderID"].Value = iOrderNum;
 
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";
@@ -132,16 +119,14 @@ namespace fabStatistics
         }
         public XmlDocument ValueOfOrdersForPeriodOfDays(int iPeriod)
         {
-            bool bReturn = false;
             DataSet dsRet;
             SqlDataAdapter oAdapter =
                 new SqlDataAdapter("SELECT CostCalculator, SUM(TotalCostPrice) AS TotalCostPrice, SUM(TotalWholeSalePrice) AS TotalWholeSalePrice, SUM(TotalRetailPrice) AS TotalRetailPrice FROM (SELECT * FROM vw_reporting_OrderDetails WHERE DateCreated > @DateFrom) od GROUP BY CostCalculator ", connFabOps);
             XmlDataDocument oXMLDoc  = new XmlDataDocument();
 			            
             oAdapter.SelectCommand.Parameters.Add("@DateFrom", SqlDbType.SmallDateTime);
-            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateAndTime.Now.AddDays(checked(0-iPeriod));
+            oAdapter.SelectCommand.Parameters["@DateFrom"].Value = DateTime.Now.AddDays(-iPeriod);
             dsRet = new DataSet();
-            bReturn = true;
             oAdapter.Fill(dsRet);
             dsRet.DataSetName = "OrderHistory";
             dsRet.Tables[0].TableName="OrderHistoryItem";

@@ -51,8 +51,6 @@ namespace fabStatistics
         public string CustomerOrders()
         {
             CustomerStatistics customerStatistics = new CustomerStatistics();
-            XmlDataDocument xmlDoc = new XmlDataDocument();
-            XmlDocument xmlRet = new XmlDocument();
             return customerStatistics.CustomerOrders.GetXml();
         }
 
@@ -62,8 +60,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument OrdersForPeriod(int iPeriod)
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.GetOrdersForPeriodOfDays(iPeriod);
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.GetOrdersForPeriodOfDays(iPeriod);
         }
 
         /**/   /***************************************************************/
@@ -72,8 +70,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument TotalOrdersForPeriod(int iPeriod)
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.TotalOrdersForPeriodOfDays(iPeriod);
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.TotalOrdersForPeriodOfDays(iPeriod);
         }
 
         /**/   /***************************************************************/
@@ -82,8 +80,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument DetailedOrdersForPeriod(int iPeriod)
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.GetDetailedOrdersForPeriodOfDays(iPeriod);
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.GetDetailedOrdersForPeriodOfDays(iPeriod);
         }
 
         /**/   /***************************************************************/
@@ -92,8 +90,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument CountOfOrdersForPeriod(int iPeriod)
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.CountOfOrdersForPeriodOfDays(iPeriod);
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.CountOfOrdersForPeriodOfDays(iPeriod);
         }
 
         /**/   /***************************************************************/
@@ -102,8 +100,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument CountOfOrders()
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.CountOfOrders();
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.CountOfOrders();
         }
 
         /**/   /***************************************************************/
@@ -112,8 +110,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument ValueOfOrdersForPeriod(int iPeriod)
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.ValueOfOrdersForPeriodOfDays(iPeriod);
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.ValueOfOrdersForPeriodOfDays(iPeriod);
         }
 
         /**/   /***************************************************************/
@@ -132,8 +130,8 @@ namespace fabStatistics
         [WebMethod]
         public XmlDocument OrderDetailsForOrder(int iOrderID)
         {
-            OrderStatistics orderStatitics = new OrderStatistics();
-            return orderStatitics.GetOrderDetailsForOrderNumber(iOrderID);
+            OrderStatistics orderStatistics = new OrderStatistics();
+            return orderStatistics.GetOrderDetailsForOrderNumber(iOrderID);
         }
 
 
