@@ -27,11 +27,6 @@ Public Class Materials
 
         Dim dataMaterials As SqlDataAdapter = New SqlDataAdapter(Q_MATERIAL_LIST, Me.connFabSupplier)
         Dim dsMaterials As DataSet = New DataSet()
-        Dim bFill As Boolean
-        Dim iDel As Integer
-
-        bFill = True
-
         'Fill the Datset and return it as IXmlSerializable interface
         dataMaterials.Fill(dsMaterials)
 
@@ -82,7 +77,7 @@ Public Class Materials
             ' Any failure here, including a closed connection, is caught and becomes a False
             ' result, and the exception is dropped.
             cmdUpdateStockCountsCost.ExecuteNonQuery()
-        Catch exInvMeterCount As Exception
+        Catch exCostChange As Exception
             UpdateMaterialsCostByPercentage = False
         End Try
         Me.connFabSupplier.Close()

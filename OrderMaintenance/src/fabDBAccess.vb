@@ -8,8 +8,7 @@ Imports RegistryAccess
 Public Class fabDBAccess
     Dim objRegistry As New RegistryAccess.RegistryData
     Protected connFabSupplier As System.Data.SqlClient.SqlConnection
-    Private strConnection As String = objRegistry.DotNetSupplierConnectionString()
-    Private strConnectionString As String = strConnection
+    Private strConnectionString As String = objRegistry.DotNetSupplierConnectionString()
 
     Private Sub CreateDBConnection()
         If connFabSupplier Is Nothing Then

@@ -43,7 +43,7 @@ Public Class RenroRel_Fenvilor
     <WebMethod()> _
     Public Function GetTemplateList(ByVal strUserID As String, ByVal strPassword As String, ByVal strTemplateType As String) As System.Xml.XmlDocument
         Dim xmllist As New TemplateListProvider
-        Dim XMLPermDOC As New System.Xml.XmlDocument
+        Dim XMLPermDOC As System.Xml.XmlDocument
         XMLPermDOC = xmllist.GetTemplateList(strTemplateType)
         Return XMLPermDOC
     End Function
@@ -52,7 +52,7 @@ Public Class RenroRel_Fenvilor
     <WebMethod()> _
     Public Function GetAllTemplatesForUser(ByVal strUserID As String, ByVal strPassword As String) As System.Xml.XmlDocument
         Dim xmllist As New TemplateListProvider
-        Dim XMLPermDOC As New System.Xml.XmlDocument
+        Dim XMLPermDOC As System.Xml.XmlDocument
         XMLPermDOC = xmllist.GetTemplateList("All")
         Return XMLPermDOC
     End Function

@@ -36,7 +36,7 @@ Public Class TemplateListProvider
         Dim strfilename As String
         Dim strExtTypes() As String
         Dim nLocRows As Integer, nLocCounter As Integer, nTypeCounter As Integer
-        Dim mydoctemps As New XmlDataDocument
+        Dim mydoctemps As XmlDataDocument
         mydoctemps = TemplateLocations("ByLoc")
         mydoc.LoadXml("<Templates xmlns:dot=""urn:fabtemplates""></Templates>")
         Select Case UCase(ttTemplate)
@@ -51,7 +51,7 @@ Public Class TemplateListProvider
                     strFullFileName = mydoctemps.LastChild.ChildNodes(nLocCounter).ChildNodes(0).InnerText
                     strFilePath = mydoctemps.LastChild.ChildNodes(nLocCounter).ChildNodes(1).InnerText
                     For nTypeCounter = 0 To strExtTypes.GetLength(0) - 1
-                        strfilename = Dir(strFullFileName & "*." & CType(strExtTypes.GetValue(nTypeCounter), String))
+                        strfilename = Dir(strFullFileName & "*." & strExtTypes(nTypeCounter))
 
                         Do While strfilename <> ""
                             Dim strPrefix As String, thenewelement, thefilenameelement, thefilepathelement, thedateelement, theextendedelement As System.Xml.XmlElement

@@ -75,8 +75,8 @@ Public Class Job
         dsJobDetails.Tables(1).TableName = "Tasks"
 
 
-        Dim primaryKeyColumn As New DataColumn
-        Dim foreignKeyColumn As New DataColumn
+        Dim primaryKeyColumn As DataColumn
+        Dim foreignKeyColumn As DataColumn
         primaryKeyColumn = dsJobDetails.Tables("Jobs").Columns("JobID")
         foreignKeyColumn = dsJobDetails.Tables("Tasks").Columns("JobID")
         ' By default the relation also adds a unique constraint on Jobs.JobID and a foreign key on

@@ -29,7 +29,6 @@ Public Class Products
     Private Function GetProductList() As DataSet
         Dim sdaProductList As New SqlDataAdapter("Select * from vw_ProductCatalogItems", connFabOps)
         Dim dsProductList As New DataSet
-        Dim lSuccess As Boolean = True
 
         sdaProductList.Fill(dsProductList)
         dsProductList.DataSetName = "ProductList"

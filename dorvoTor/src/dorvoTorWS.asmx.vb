@@ -59,7 +59,7 @@ Public Class wsDorvoTor
         Dim strProposedPONumber As String
         Dim strActualPONumber As String
 
-        Dim strOrderNumber As String = CStr(Format(Date.Now, "ddmmyyhhmmss"))
+        Dim strOrderNumber As String = Format(Date.Now, "ddmmyyhhmmss")
 
         'Extract Order header information
         Dim xddOrderInfo As New XmlDataDocument

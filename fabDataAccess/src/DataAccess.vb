@@ -44,8 +44,7 @@ Public Class DataAccess
     rk.Close()
     ' Only the data source varies; e.g. a registry value FAB01 yields "data source=FAB01;initial
     ' catalog=FabOperations;...".
-    Dim connStr As String = "data source=" & sr & ";initial catalog=FabOperations;persist security info=False;user id=fabAdmin;password=<password>;workstation id=WORKSTATION.EXAMPLE;packet size=4096"
-    Return connStr
+    Return "data source=" & sr & ";initial catalog=FabOperations;persist security info=False;user id=fabAdmin;password=<password>;workstation id=WORKSTATION.EXAMPLE;packet size=4096"
   End Function
 
   Private Sub CreateDBConnection()

@@ -254,9 +254,6 @@ Public Class MaterialOrder
         Dim dsDetails As New DataSet
         dsDetails.ReadXml(xnrXMLNodeReader)
 
-        'find number of items in the detail table
-        Dim iNumLineItems As Integer = dsDetails.Tables("MaterialOrderItems").Rows.Count
-
         Dim drItemLineItems As DataRow
 
         'Add UnitCost, LineItemCost and DateAvailable Columns to the Table
@@ -279,14 +276,14 @@ Public Class MaterialOrder
                 dteAvailable = Today
                 IsOK = InsertOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             Else
-                dteAvailable = GetNextDeliveryDate(datItems.Tables("Items"), CStr(sku)).Date
+                dteAvailable = GetNextDeliveryDate(datItems.Tables("Items"), sku).Date
                 IsOK = InsertOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             End If
 
             If IsOK Then
                 drItemLineItems("UnitCost") = cost
                 drItemLineItems("LineItemCost") = cost * qty
-                drItemLineItems("DateAvailable") = CDate(dteAvailable)
+                drItemLineItems("DateAvailable") = dteAvailable
                 drItemLineItems.AcceptChanges()
             End If
         Next    'datarow object
@@ -370,9 +367,6 @@ Public Class MaterialOrder
         Dim dsDetails As New DataSet
         dsDetails.ReadXml(xnrXMLNodeReader)
 
-        'find number of items in the detail table
-        Dim iNumLineItems As Integer = dsDetails.Tables("MaterialOrderItems").Rows.Count
-
         Dim drItemLineItems As DataRow
 
         'Add UnitCost, LineItemCost and DateAvailable Columns to the Table
@@ -395,14 +389,14 @@ Public Class MaterialOrder
                 dteAvailable = Today
                 IsOK = UpdateOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             Else
-                dteAvailable = GetNextDeliveryDate(datItems.Tables("Items"), CStr(sku)).Date
+                dteAvailable = GetNextDeliveryDate(datItems.Tables("Items"), sku).Date
                 IsOK = UpdateOrderItem(iOrderID, sku, qty, cost, dteAvailable)
             End If
 
             If IsOK Then
                 drItemLineItems("UnitCost") = cost
                 drItemLineItems("LineItemCost") = cost * qty
-                drItemLineItems("DateAvailable") = CDate(dteAvailable)
+                drItemLineItems("DateAvailable") = dteAvailable
                 drItemLineItems.AcceptChanges()
             End If
         Next    'datarow object
@@ -421,7 +415,6 @@ Public Class MaterialOrder
     Private Function GetCustomerAddressID(ByVal CustID As String) As Integer
 
         Dim cmdSupplier As New SqlCommand
-        Dim drRecordsAffected, idrOrderClosed As DataRow
 
 
         'set command string and type 
@@ -484,7 +477,7 @@ Public Class MaterialOrder
 
     Public Function ConfirmOrder(ByVal strCustomerID As String, ByVal strRelatedOrderID As String) As XmlDataDocument
 
-        Dim myXDD As New XmlDataDocument
+        Dim myXDD As XmlDataDocument
         Dim myOrderNumber As Integer = GetInternalOrderNumber(strCustomerID, strRelatedOrderID)
 
         myXDD = GetOrderItems(myOrderNumber)
@@ -504,7 +497,6 @@ Public Class MaterialOrder
     Private Function ConfirmOrderState(ByVal strCustomerID As String, ByVal strRelatedOrderID As String) As Boolean
 
 
-        Dim drRecordsAffected, idrOrderClosed As DataRow
 
         Dim cmdSupplier As New SqlCommand
 

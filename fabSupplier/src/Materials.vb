@@ -14,7 +14,6 @@ Public Class Materials
     End Property 'MaterialsList 
 
     Private Function GetMaterialsList() As IXmlSerializable
-        Dim blnFillData As Boolean
         'dim datadapter
         Dim datAdapterMaterials As SqlDataAdapter
         'dim to hold results of query
@@ -29,7 +28,6 @@ Public Class Materials
 
         'create dataset 
         dtsMaterialsList = New DataSet
-        blnFillData = True
 
         datAdapterMaterials.Fill(dtsMaterialsList)
         connFabSupplier.Close()

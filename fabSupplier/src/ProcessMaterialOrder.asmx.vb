@@ -70,8 +70,6 @@ Public Class ProcessMaterialOrder
     <WebMethod()> Public Function MaterialsList() As String
 
         Dim objMaterials As Materials = New Materials
-        Dim xmlMaterialOrder As XmlDataDocument = New XmlDataDocument
-        Dim doc As XmlDocument = New XmlDocument
 
         Return objMaterials.MaterialsList.GetXml
 

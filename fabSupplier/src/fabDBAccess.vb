@@ -9,8 +9,7 @@ Public Class fabDBAccess
     Protected connFabSupplier As SqlConnection
 
     'define properties
-    Private strConnection As String = objRegistry.DotNetSupplierConnectionString
-    Private strConnectionString As String = strConnection
+    Private strConnectionString As String = objRegistry.DotNetSupplierConnectionString
 
     'default constructor
     Public Sub New()

@@ -44,7 +44,7 @@ Public Class wsFabConfiguration
     <WebMethod()> _
     Public Function GetXMLConfigAsString(ByVal strUserID As String, ByVal strPassword As String) As String
         Dim Config As New Configuration
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As Xml.XmlDocument
         xmlDoc = Config.XMLData
         
         Return xmlDoc.OuterXml
